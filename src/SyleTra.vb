@@ -222,8 +222,8 @@ Public Class SyleTra
             xnode_bill = centreTerms.DocumentElement.SelectSingleNode("//BillInfo/BillHeader")
             ' CustomerCode and TaxType are read from the bill header. TaxType becomes
             ' Category, which drives the tax labels and columns.
-            Custcode = xnode_bill.Attributes.Item("CustomerCode").Value
-            Category = CInt(xnode_bill.Attributes.Item("TaxType").Value)
+            Custcode = xnode_bill.Attributes("CustomerCode").Value
+            Category = CInt(xnode_bill.Attributes("TaxType").Value)
             If Custcode <> "" And Custcode <> 0 And Custcode IsNot Nothing Then
                 xdoc_custinfo = New XmlDocument
                 Dim cust_str As String = GETCustomerXML(Custcode)
