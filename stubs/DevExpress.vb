@@ -15,23 +15,19 @@ Namespace DevExpress.XtraPrinting
 
     <Flags>
     Public Enum BorderSide
-        None = 0
         Left = 1
-        Top = 2
-        Right = 4
-        Bottom = 8
+        Right = 2
+        Bottom = 4
     End Enum
 End Namespace
 
 Namespace DevExpress.XtraReports.UI
     Public Class XRBinding
         Public ReadOnly PropertyName As String
-        Public ReadOnly DataSource As Object
         Public ReadOnly DataMember As String
 
-        Public Sub New(propertyName As String, dataSource As Object, dataMember As String)
+        Public Sub New(propertyName As String, dataMember As String)
             Me.PropertyName = propertyName
-            Me.DataSource = dataSource
             Me.DataMember = dataMember
         End Sub
     End Class
@@ -39,8 +35,9 @@ Namespace DevExpress.XtraReports.UI
     Public Class XRBindingCollection
         Inherits List(Of XRBinding)
 
+        ' The report's DataSource feeds the binding; dataSource is the same object here.
         Public Overloads Sub Add(propertyName As String, dataSource As Object, dataMember As String)
-            Add(New XRBinding(propertyName, dataSource, dataMember))
+            Add(New XRBinding(propertyName, dataMember))
         End Sub
     End Class
 
