@@ -224,7 +224,7 @@ Public Class SyleTra
             ' Category, which drives the tax labels and columns.
             Custcode = xnode_bill.Attributes("CustomerCode").Value
             Category = CInt(xnode_bill.Attributes("TaxType").Value)
-            If Custcode <> "" And Custcode <> 0 And Custcode IsNot Nothing Then
+            If Custcode <> "" AndAlso Custcode <> 0 AndAlso Custcode IsNot Nothing Then
                 xdoc_custinfo = New XmlDocument
                 Dim cust_str As String = GETCustomerXML(Custcode)
                 If cust_str.Contains("<CustomerInfo>") Then
@@ -359,7 +359,7 @@ Public Class SyleTra
 
             ' The customer name, address, place of supply and delivery address are filled only
             ' for a bill with a customer.
-            If Custcode <> 0 Then
+            If Custcode <> "" AndAlso Custcode <> 0 Then
                 XrTaxinvoice.lblCustomerName.Text = xnode_cust.Attributes("CustomerName").Value & " " & xnode_cust.Attributes("CustomerCode").Value
                 Dim GstCustinvoice As New StringBuilder
                 Dim str_detpt_cust As New StringBuilder

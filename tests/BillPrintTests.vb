@@ -92,6 +92,7 @@ Public Class BillPrintTests
         Dim r = Print(901, 4)
         Assert.Equal({"", "", "", ""}, {"lblCustomerName", "lblAddress1", "cellPlaceOfSupply", "cellDaName"}.Select(Function(name) Text(r, name)))
         Assert.Equal("S901-T3-T4", Text(r, "lblInvoiceNo"))
+        Assert.Equal("", Text(Print(902, 5), "lblCustomerName"))
     End Sub
 
     <Fact>

@@ -1,6 +1,7 @@
 -- Test bills of stores 901 and 902, dated 2026-12-01, series T, terminal 3:
 -- 1 tax invoice with a customer, 2 credit note, 3 IGST (TaxType 2), 4 cancelled walk-in UTGST
--- bill with two tax rates, coupons and vouchers, 5 a bill of a store with no brand name.
+-- bill with two tax rates, coupons and vouchers, 5 a bill of a store with no brand name and no
+-- customer code.
 DELETE FROM BillPayment WHERE StoreCode IN (901, 902);
 DELETE FROM BillDetail WHERE StoreCode IN (901, 902);
 DELETE FROM BillHeader WHERE StoreCode IN (901, 902);
@@ -19,7 +20,7 @@ VALUES (901, '2026-12-01', 'T', 1, 3, 1, 1, 0, 9001, '29', 'Karnataka', '4 Park 
   (901, '2026-12-01', 'T', 2, 3, 2, 1, 0, 9001, '29', 'Karnataka', '', '', '11:00', -525, '', 'Size exchange'),
   (901, '2026-12-01', 'T', 3, 3, 1, 2, 0, 9001, '27', 'Maharashtra', '', '', '12:00', 1120, '', ''),
   (901, '2026-12-01', 'T', 4, 3, 1, 3, 1, 0, '', '', '', '', '13:00', 378, '', ''),
-  (902, '2026-12-01', 'T', 5, 3, 1, 1, 0, 0, '', '', '', '', '14:00', 105, '', '');
+  (902, '2026-12-01', 'T', 5, 3, 1, 1, 0, NULL, '', '', '', '', '14:00', 105, '', '');
 INSERT INTO BillDetail (StoreCode, BillDate, BillSeries, BillNumber, SNo, ProductName, HSNCode, Quantity, Price, MRPNew, BaseValue, Discount1,
   CSTValue, CGSTAmount, LSTValue, SGSTAmount, TaxAmount, TransactionAmount, AlternateProductCodes, ConfigColName, ConfigCol)
 VALUES (901, '2026-12-01', 'T', 1, 1, 'Cotton Shirt', '6205', 2, 500, 525, 1000, 0, 2.5, 25, 2.5, 25, 50, 1050, 'SH-01', 'Size', 'M'),

@@ -23,11 +23,11 @@ CREATE TABLE IF NOT EXISTS Customer (
   CALandLine VARCHAR(20) NOT NULL DEFAULT '', CIN VARCHAR(30) NOT NULL DEFAULT '', GSTNumber VARCHAR(15) NOT NULL DEFAULT '');
 
 -- TransId 1 is a sale, 2 a return; TaxType 1 CGST + SGST, 2 IGST, 3 CGST + UTGST;
--- TransactionValidity 1 marks a cancelled bill; CustomerCode 0 a walk-in bill.
+-- TransactionValidity 1 marks a cancelled bill; CustomerCode 0 or NULL (printed empty) a walk-in bill.
 CREATE TABLE IF NOT EXISTS BillHeader (
   StoreCode INT, BillDate DATE, BillSeries VARCHAR(10), BillNumber INT,
   TerminalNumber INT NOT NULL, TransId INT NOT NULL DEFAULT 1, TaxType INT NOT NULL DEFAULT 1,
-  TransactionValidity INT NOT NULL DEFAULT 0, CustomerCode INT NOT NULL DEFAULT 0,
+  TransactionValidity INT NOT NULL DEFAULT 0, CustomerCode INT DEFAULT 0,
   PODState VARCHAR(10) NOT NULL DEFAULT '', PODStateName VARCHAR(50) NOT NULL DEFAULT '',
   PODAddress1 VARCHAR(100) NOT NULL DEFAULT '', PODAddress2 VARCHAR(100) NOT NULL DEFAULT '', PODAddress3 VARCHAR(100) NOT NULL DEFAULT '',
   PODPinCode VARCHAR(10) NOT NULL DEFAULT '', BillTime VARCHAR(8) NOT NULL DEFAULT '', BillAmount DECIMAL(12,2) NOT NULL,
