@@ -191,7 +191,7 @@ Public Class SyleTra
                 xdoc = New XmlDocument
                 xdoc.LoadXml(str_ssp_BillCopyDetail4Print)
             Else
-                Throw New ApplicationException(str_ssp_BillCopyHeader4Print & " - " & "ssp_BillCopyDetail4Print")
+                Throw New ApplicationException(str_ssp_BillCopyDetail4Print & " - " & "ssp_BillCopyDetail4Print")
             End If
 
             Dim encryptpayitem As Integer = CInt(Helper.GetOptionValue4ParamKey("EncryptMobile&Email", Print_StoreCode, Con, Nothing))
@@ -206,7 +206,7 @@ Public Class SyleTra
                     xml_str_ssp_GetStoreDetails4PrintOut = New XmlDocument
                     xml_str_ssp_GetStoreDetails4PrintOut.LoadXml(temp_str_ssp_GetStoreDetails4PrintOut)
                 Else
-                    Throw New ApplicationException(str_ssp_BillCopyHeader4Print & " - " & "ssp_GetStoreDetails4PrintOut")
+                    Throw New ApplicationException(temp_str_ssp_GetStoreDetails4PrintOut & " - " & "ssp_GetStoreDetails4PrintOut")
                 End If
             End If
             Dim store As New Fennoren.Shopaid.Data4Sql.Store("StoreCode=" & StoreCode, Con)
@@ -230,7 +230,7 @@ Public Class SyleTra
                 If cust_str.Contains("<CustomerInfo>") Then
                     xdoc_custinfo.LoadXml(cust_str)
                 Else
-                    Throw New ApplicationException(str_ssp_BillCopyHeader4Print & " - " & "ssp_GetCustomerDetails4Print")
+                    Throw New ApplicationException(cust_str & " - " & "ssp_GetCustomerDetails4Print")
                 End If
             Else
                 ' With no customer, an empty CustomerDetails element is loaded, so xnode_cust
@@ -559,7 +559,7 @@ Public Class SyleTra
                 If BillPaydr("IsDiscount") = 0 Then
                     If BillPaydr("PaymentMode") = "Coupon" Then
                         If GstDetails.Length > 0 Then
-                            GstDetails.Append(" , " & BillPaydr("PaymentMode") & "=" & "(" & BillPaydr("ModeReference") & "," & "coupon type=" & BillPaydr("ModeType") & "Amount=" & BillPaydr("Amount") & ")")
+                            GstDetails.Append(" , " & BillPaydr("PaymentMode") & "=" & "(" & BillPaydr("ModeReference") & "," & "coupon type=" & BillPaydr("ModeType") & "," & "Amount=" & BillPaydr("Amount") & ")")
                         Else
                             GstDetails.Append(BillPaydr("PaymentMode") & "=" & "(" & BillPaydr("ModeReference") & "," & "Coupon type=" & BillPaydr("ModeType") & "," & "Amount=" & BillPaydr("Amount") & ")")
                         End If
@@ -843,6 +843,10 @@ Public Class SyleTra
 
         Catch ex As Exception
             Throw New ApplicationException("GETCustomerXML - ErrChk - " & ErrChk.ToString)
+        Finally
+            If Cmd IsNot Nothing Then
+                Cmd.Dispose()
+            End If
         End Try
     End Function
 End Class

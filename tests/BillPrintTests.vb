@@ -97,7 +97,7 @@ Public Class BillPrintTests
 
     <Fact>
     Public Sub CouponAndVoucherPaymentsAreJoined()
-        Assert.Equal("Payment Details : Cash = 78.00 , Coupon=(CP1,coupon type=FLATAmount=100.00) , GV=(GV9,Amount=200.00)" &
+        Assert.Equal("Payment Details : Cash = 78.00 , Coupon=(CP1,coupon type=FLAT,Amount=100.00) , GV=(GV9,Amount=200.00)" &
             "Coupon=(CPD,Coupon type=PCT Amount=50.00)GV: GVD, Amount=25.00)", Text(Print(901, 4), "lblPDetails"))
     End Sub
 
