@@ -109,7 +109,7 @@ Public Class SyleTra
         Dim rowIndex As Integer
         Dim GstDetails As New StringBuilder
         Dim sr As StringReader
-        Dim PrecisionRs As String = ""
+        Dim Stage As String = ""
         Dim Category As Integer = 0
         Dim ClientName As String = ""
         Dim Custcode As String
@@ -147,12 +147,11 @@ Public Class SyleTra
         Dim FontSize As Integer
         Dim font1 As Font
 
-        ' PrecisionRs is a stage marker, not a precision. It is moved forward as the work
-        ' proceeds and appended to the error text, so a failure report shows which stage was
-        ' reached.
+        ' Stage is moved forward as the work proceeds and appended to the error text, so a
+        ' failure report shows which stage was reached.
         Try
             ParamTable = New Hashtable()
-            PrecisionRs = "1"
+            Stage = "1"
             Con = Helper.GetConnection()
             ' The connection is opened only when it is not already open, but the Finally block
             ' closes it in every case.
@@ -176,7 +175,7 @@ Public Class SyleTra
             str_ssp_BillCopyHeader4Print = BillPrintHelper.GetBillCopyHeader4Print(Con, ParamTable, Action_Taken)
             str_ssp_BillCopyDetail4Print = BillPrintHelper.GetBillCopyDetail4Print(Con, ParamTable, Action_Taken)
 
-            PrecisionRs = "2"
+            Stage = "2"
 
             ' The helper result is accepted only if it contains a BillInfo element. Any other
             ' text is treated as an error message and carried into the exception.
@@ -197,7 +196,7 @@ Public Class SyleTra
             Dim encryptpayitem As Integer = CInt(Helper.GetOptionValue4ParamKey("EncryptMobile&Email", Print_StoreCode, Con, Nothing))
             Dim GSTPrint As Integer = CInt(Helper.GetOptionValue4ParamKey("GSTPrintConfigColumn", Print_StoreCode, Con, Nothing))
 
-            PrecisionRs = "3"
+            Stage = "3"
             ' Store details are read only for a nonzero store code, and the result must
             ' contain a StoreDetails element.
             If StoreCode <> 0 Then
@@ -215,7 +214,7 @@ Public Class SyleTra
             Precision = Fennoren.Web.Help.Helper.GetPrecision4FormatFnc(store.Precision)
             PrecisionQty = Fennoren.Web.Help.Helper.GetPrecision4XtraReportQty(Con, False, StoreCode, False, Nothing, False, Nothing)
 
-            PrecisionRs = "4"
+            Stage = "4"
             xnode_store = xml_str_ssp_GetStoreDetails4PrintOut.DocumentElement.SelectSingleNode("//StoreDetails/Store")
             ClientName = Fennoren.Shopaid.Data4Sql.Setup.GetClientName(Con)
 
@@ -241,7 +240,7 @@ Public Class SyleTra
                 xdoc_custinfo = New XmlDocument
                 xdoc_custinfo.LoadXml(str_GetCustomerXML)
             End If
-            PrecisionRs = "5"
+            Stage = "5"
             xnode_cust = xdoc_custinfo.DocumentElement.SelectSingleNode("//CustomerInfo/CustomerDetails")
             ' The line items come from the same detail XML, read a second time into a DataSet.
             ' The bindings below expect it to yield a table named Product as its first table.
@@ -250,7 +249,7 @@ Public Class SyleTra
             Dim dsBalance As New DataSet("Product")
             dsBalance.ReadXml(sr)
 
-            PrecisionRs = "6"
+            Stage = "6"
             Dim Strstorebran As String
             If xnode_store.Attributes("StoreBrandName").Value <> "" Then
                 Strstorebran = xnode_store.Attributes("StoreBrandName").Value
@@ -273,7 +272,7 @@ Public Class SyleTra
                 XrTaxinvoice.lblUTGST.Text = "UTGST"
             End If
             XrTaxinvoice.cellStrBrName.Text = Strstorebran
-            PrecisionRs = "7"
+            Stage = "7"
 
             ' Each store address part is printed only when it is neither empty nor "0"; "0"
             ' counts as unset here and in the blocks below.
@@ -323,7 +322,7 @@ Public Class SyleTra
             If xnode_store.Attributes("CIN").Value <> "" Then
                 GstDetails.Append("CIN: " & xnode_store.Attributes("CIN").Value & vbCrLf)
             End If
-            PrecisionRs = "8"
+            Stage = "8"
             XrTaxinvoice.lblStoreAdd.Text = GstDetails.ToString()
             Validity = CInt(xnode_bill.Attributes("TransactionValidity").Value)
             TransId = CInt(xnode_bill.Attributes("TransId").Value)
@@ -355,7 +354,7 @@ Public Class SyleTra
             End If
 
             XrTaxinvoice.cellHead.Text = vbCrLf & ClientName & vbCrLf & Type & vbCrLf
-            PrecisionRs = "9"
+            Stage = "9"
 
             ' The customer name, address, place of supply and delivery address are filled only
             ' for a bill with a customer.
@@ -428,7 +427,7 @@ Public Class SyleTra
 
             End If
 
-            PrecisionRs = "1005"
+            Stage = "1005"
             ' For store 12, terminal 3, series "A" and number 125 this gives "S12-T3-A125".
             XrTaxinvoice.lblInvoiceNo.Text = "S" & Print_StoreCode & "-" & "T" & Print_TerminalNumber & "-" & BillFullNumber
 
@@ -442,7 +441,7 @@ Public Class SyleTra
             ' uses its absolute value.
             XrTaxinvoice.lblAmtInWords.Text = Fennoren.Web.Help.Helper.AmountInWords(xnode_bill.Attributes("BillAmount").Value)
 
-            PrecisionRs = "14"
+            Stage = "14"
             XrTaxinvoice.DataSource = dsBalance
             XrTaxinvoice.DataMember = "Product"
             Dim ConfigColumnHeaderName As String = ""
@@ -528,7 +527,7 @@ Public Class SyleTra
 
             XrTaxinvoice.lblConfigCol.Text = ConfigColumnHeaderName
 
-            PrecisionRs = "997"
+            Stage = "997"
             'PAYMENT DETAILS 
             If GstDetails.Length > 0 Then
                 GstDetails.Remove(0, GstDetails.Length)
@@ -547,7 +546,7 @@ Public Class SyleTra
             ' report. The product table was read first, so Tables(0) and the Product data
             ' member still point at the line items.
             rdr1.Fill(dsBalance, "BillPayments")
-            PrecisionRs = "290"
+            Stage = "290"
 
             prodrows = Nothing
             ' Ordinary payments (IsDiscount 0) are joined with " , ". Cash 500 followed by a
@@ -555,7 +554,7 @@ Public Class SyleTra
             ' payments (IsDiscount 1) print only for Coupon and GV and are appended with no
             ' separator. All other rows are skipped.
             For Each BillPaydr As DataRow In dsBalance.Tables("BillPayments").Rows
-                PrecisionRs = "23"
+                Stage = "23"
                 If BillPaydr("IsDiscount") = 0 Then
                     If BillPaydr("PaymentMode") = "Coupon" Then
                         If GstDetails.Length > 0 Then
@@ -578,10 +577,10 @@ Public Class SyleTra
                         End If
                     Else
                         If GstDetails.Length > 0 Then
-                            PrecisionRs = "25"
+                            Stage = "25"
                             GstDetails.Append(" , " & BillPaydr("PaymentMode") & " = " & BillPaydr("Amount"))
                         Else
-                            PrecisionRs = "26"
+                            Stage = "26"
                             GstDetails.Append(BillPaydr("PaymentMode") & " = " & BillPaydr("Amount"))
                         End If
                     End If
@@ -595,14 +594,14 @@ Public Class SyleTra
                 End If
 
             Next
-            PrecisionRs = "27"
+            Stage = "27"
 
             ' The heading is inserted last so the separator logic above can test for an empty
             ' builder.
             GstDetails.Insert(0, "Payment Details : ")
             XrTaxinvoice.lblPDetails.Text = GstDetails.ToString()
 
-            PrecisionRs = "28"
+            Stage = "28"
             ParamTable = New Hashtable()
             TransID4Tax = CInt(xnode_bill.Attributes("TransId").Value)
             ParamTable.Add("TransDate", Print_TransactionDate)
@@ -801,12 +800,12 @@ Public Class SyleTra
             Return XrTaxinvoice
 
         Catch ex As System.IO.IOException
-            Throw New ApplicationException(PrecisionRs & "Server Error    " & ex.Message)
+            Throw New ApplicationException(Stage & "Server Error    " & ex.Message)
         Catch ex As DbException
             Helper.FormatErrorMessage(ex, ErrorMsgFormat.Plain)
-            Throw New ApplicationException("Internal Server Error    " & PrecisionRs)
+            Throw New ApplicationException("Internal Server Error    " & Stage)
         Catch ex As Exception
-            Throw New ApplicationException(ex.Message & "   " & PrecisionRs)
+            Throw New ApplicationException(ex.Message & "   " & Stage)
         Finally
             If Con IsNot Nothing Then
                 Con.Close()
