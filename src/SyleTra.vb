@@ -101,7 +101,7 @@ Public Class SyleTra
     ''' </summary>
     Public Function CreatePrint() As Object Implements Fennoren.Shopaid.Interfaces.IBillPrint.CreatePrint
         Dim xdoc As New XmlDocument
-        Dim rdr1 As DbDataAdapter = Nothing
+        Dim PaymentAdapter As DbDataAdapter = Nothing
         Dim xdoc_custinfo As XmlDocument
         Dim xml_str_ssp_GetStoreDetails4PrintOut As XmlDocument = Nothing
         Dim prodrows() As DataRow = Nothing
@@ -129,7 +129,7 @@ Public Class SyleTra
         Dim str_ssp_BillCopyDetail4Print As String
         Dim temp_str_ssp_GetStoreDetails4PrintOut As String
         Dim Row1 As XRTableRow
-        Dim centreTerms As XmlDocument
+        Dim xdoc_billheader As XmlDocument
         Dim Cell As XRTableCell
         Dim ds4TaxDetails As DataSet
         Dim BaseValue As Double
@@ -138,7 +138,7 @@ Public Class SyleTra
         Dim Total_BillQty As Double = 0
         Dim Total_OldDisc As Double = 0
         Dim Total_BaseVal As Double = 0
-        Dim Total_Tax As Double
+        Dim Total_Cess As Double
         Dim Total_Amt As Double
         Dim Total_IGST As Double
         Dim Total_SGST As Double
@@ -180,8 +180,8 @@ Public Class SyleTra
             ' The helper result is accepted only if it contains a BillInfo element. Any other
             ' text is treated as an error message and carried into the exception.
             If str_ssp_BillCopyHeader4Print.Contains("<BillInfo>") Then
-                centreTerms = New XmlDocument
-                centreTerms.LoadXml(str_ssp_BillCopyHeader4Print)
+                xdoc_billheader = New XmlDocument
+                xdoc_billheader.LoadXml(str_ssp_BillCopyHeader4Print)
             Else
                 Throw New ApplicationException(str_ssp_BillCopyHeader4Print & " - " & "ssp_BillCopyHeader4Print")
             End If
@@ -218,7 +218,7 @@ Public Class SyleTra
             xnode_store = xml_str_ssp_GetStoreDetails4PrintOut.DocumentElement.SelectSingleNode("//StoreDetails/Store")
             ClientName = Fennoren.Shopaid.Data4Sql.Setup.GetClientName(Con)
 
-            xnode_bill = centreTerms.DocumentElement.SelectSingleNode("//BillInfo/BillHeader")
+            xnode_bill = xdoc_billheader.DocumentElement.SelectSingleNode("//BillInfo/BillHeader")
             ' CustomerCode and TaxType are read from the bill header. TaxType becomes
             ' Category, which drives the tax labels and columns.
             Custcode = xnode_bill.Attributes("CustomerCode").Value
@@ -250,11 +250,11 @@ Public Class SyleTra
             dsBalance.ReadXml(sr)
 
             Stage = "6"
-            Dim Strstorebran As String
+            Dim BrandOrStoreName As String
             If xnode_store.Attributes("StoreBrandName").Value <> "" Then
-                Strstorebran = xnode_store.Attributes("StoreBrandName").Value
+                BrandOrStoreName = xnode_store.Attributes("StoreBrandName").Value
             Else
-                Strstorebran = xnode_store.Attributes("StoreName").Value
+                BrandOrStoreName = xnode_store.Attributes("StoreName").Value
             End If
             XrTaxinvoice = New RSyleTra()
 
@@ -271,7 +271,7 @@ Public Class SyleTra
                 XrTaxinvoice.XrTableCell34.Text = "UTGST"
                 XrTaxinvoice.lblUTGST.Text = "UTGST"
             End If
-            XrTaxinvoice.cellStrBrName.Text = Strstorebran
+            XrTaxinvoice.cellStrBrName.Text = BrandOrStoreName
             Stage = "7"
 
             ' Each store address part is printed only when it is neither empty nor "0"; "0"
@@ -361,7 +361,7 @@ Public Class SyleTra
             If Custcode <> "" AndAlso Custcode <> 0 Then
                 XrTaxinvoice.lblCustomerName.Text = xnode_cust.Attributes("CustomerName").Value & " " & xnode_cust.Attributes("CustomerCode").Value
                 Dim GstCustinvoice As New StringBuilder
-                Dim str_detpt_cust As New StringBuilder
+                Dim DeliveryAddress As New StringBuilder
 
                 If xnode_cust.Attributes("CAAddress1").Value <> "" And xnode_cust.Attributes("CAAddress1").Value <> "0" Then
                     GstCustinvoice.Append(xnode_cust.Attributes("CAAddress1").Value & "," & vbCrLf)
@@ -408,22 +408,22 @@ Public Class SyleTra
                 Dim str_dep As New StringBuilder
 
                 If xnode_bill.Attributes("PODAddress1").Value <> "" And xnode_bill.Attributes("PODAddress1").Value <> "0" Then
-                    str_detpt_cust.Append(Trim(xnode_bill.Attributes("PODAddress1").Value) & "," & vbCrLf)
+                    DeliveryAddress.Append(Trim(xnode_bill.Attributes("PODAddress1").Value) & "," & vbCrLf)
                 End If
                 If xnode_bill.Attributes("PODAddress2").Value <> "" And xnode_bill.Attributes("PODAddress2").Value <> "0" Then
-                    str_detpt_cust.Append(xnode_bill.Attributes("PODAddress2").Value & "," & vbCrLf)
+                    DeliveryAddress.Append(xnode_bill.Attributes("PODAddress2").Value & "," & vbCrLf)
                 End If
                 If xnode_bill.Attributes("PODAddress3").Value <> "" And xnode_bill.Attributes("PODAddress3").Value <> "0" Then
-                    str_detpt_cust.Append(xnode_bill.Attributes("PODAddress3").Value & "," & vbCrLf)
+                    DeliveryAddress.Append(xnode_bill.Attributes("PODAddress3").Value & "," & vbCrLf)
                 End If
                 If xnode_bill.Attributes("PODPinCode").Value <> "" And xnode_bill.Attributes("PODPinCode").Value <> "0" Then
-                    str_detpt_cust.Append(xnode_bill.Attributes("PODPinCode").Value & "," & vbCrLf)
+                    DeliveryAddress.Append(xnode_bill.Attributes("PODPinCode").Value & "," & vbCrLf)
                 End If
                 If xnode_bill.Attributes("PODStateName").Value <> "" And xnode_bill.Attributes("PODStateName").Value <> "0" Then
-                    str_detpt_cust.Append(xnode_bill.Attributes("PODStateName").Value & "," & vbCrLf)
+                    DeliveryAddress.Append(xnode_bill.Attributes("PODStateName").Value & "," & vbCrLf)
                 End If
 
-                XrTaxinvoice.cellDaName.Text = str_detpt_cust.ToString()
+                XrTaxinvoice.cellDaName.Text = DeliveryAddress.ToString()
 
             End If
 
@@ -466,7 +466,7 @@ Public Class SyleTra
                 Total_CGST = Total_CGST + CDbl(drProdDetails("CGSTAmount"))
                 Total_SGST = Total_SGST + CDbl(drProdDetails("SGSTAmount"))
                 Total_IGST = Total_IGST + CDbl(drProdDetails("CGSTAmount"))
-                Total_Tax = Total_Tax + CDbl(drProdDetails("CESSAmount"))
+                Total_Cess = Total_Cess + CDbl(drProdDetails("CESSAmount"))
                 Total_Amt = Total_Amt + CDbl(drProdDetails("TaxAmount"))
                 Total_BillQty = Total_BillQty + CDbl(drProdDetails("Quantity"))
                 Total_OldDisc = Total_OldDisc + CDbl(drProdDetails("Discount1"))
@@ -520,7 +520,7 @@ Public Class SyleTra
 
             XrTaxinvoice.cellTotalBaseValue.Text = Format(Total_BaseVal, Precision)
 
-            XrTaxinvoice.cellTotalCESS.Text = Format(Total_Tax, Precision)
+            XrTaxinvoice.cellTotalCESS.Text = Format(Total_Cess, Precision)
 
             ' The grand total is taken from the bill header rather than summed from the lines.
             XrTaxinvoice.cellTotalAmount.Text = Format(Math.Abs(CDbl(xnode_bill.Attributes("BillAmount").Value)), Precision)
@@ -540,12 +540,12 @@ Public Class SyleTra
             Cmd.Parameters.Add(Factory.CreateParameter(Con, "BSeries", Print_TransactionSeries))
             Cmd.Parameters.Add(Factory.CreateParameter(Con, "BNumber", Print_TransactionNumber))
             Cmd.Parameters.Add(Factory.CreateParameter(Con, "SCode", Print_StoreCode))
-            rdr1 = Helper.GetDataAdapter()
-            rdr1.SelectCommand = Cmd
+            PaymentAdapter = Helper.GetDataAdapter()
+            PaymentAdapter.SelectCommand = Cmd
             ' The payments are filled as a second table into the same DataSet that feeds the
             ' report. The product table was read first, so Tables(0) and the Product data
             ' member still point at the line items.
-            rdr1.Fill(dsBalance, "BillPayments")
+            PaymentAdapter.Fill(dsBalance, "BillPayments")
             Stage = "290"
 
             prodrows = Nothing
@@ -768,10 +768,10 @@ Public Class SyleTra
                 End If
             Next
 
-            ' Strstorebran already falls back to the store name, so ClientName is used only
+            ' BrandOrStoreName already falls back to the store name, so ClientName is used only
             ' when both the brand and the store name are empty.
-            If Strstorebran <> "" Then
-                XrTaxinvoice.BrandORsetupName.Text = Strstorebran
+            If BrandOrStoreName <> "" Then
+                XrTaxinvoice.BrandORsetupName.Text = BrandOrStoreName
             Else
                 XrTaxinvoice.BrandORsetupName.Text = ClientName
             End If
@@ -813,8 +813,8 @@ Public Class SyleTra
             If Cmd IsNot Nothing Then
                 Cmd.Dispose()
             End If
-            If rdr1 IsNot Nothing Then
-                rdr1.Dispose()
+            If PaymentAdapter IsNot Nothing Then
+                PaymentAdapter.Dispose()
             End If
             If rdr IsNot Nothing Then
                 rdr.Close()
