@@ -104,7 +104,6 @@ Public Class SyleTra
         Dim PaymentAdapter As DbDataAdapter = Nothing
         Dim xdoc_custinfo As XmlDocument
         Dim xml_str_ssp_GetStoreDetails4PrintOut As XmlDocument = Nothing
-        Dim prodrows() As DataRow = Nothing
         Dim xnode_bill As XmlNode
         Dim rowIndex As Integer
         Dim GstDetails As New StringBuilder
@@ -120,7 +119,6 @@ Public Class SyleTra
         Dim PrecisionQty As String
         Dim Validity As Integer
         Dim TransId As Integer
-        Dim TransID4Tax As Integer
         Dim ConfigColName As String
         Dim XrTaxinvoice As RSyleTra
         ' This local ParamTable hides the field of the same name for the rest of CreatePrint.
@@ -132,14 +130,10 @@ Public Class SyleTra
         Dim xdoc_billheader As XmlDocument
         Dim Cell As XRTableCell
         Dim ds4TaxDetails As DataSet
-        Dim BaseValue As Double
-        Dim Cess As Double
-        Dim ActualTaxtype As String
         Dim Total_BillQty As Double = 0
         Dim Total_OldDisc As Double = 0
         Dim Total_BaseVal As Double = 0
         Dim Total_Cess As Double
-        Dim Total_Amt As Double
         Dim Total_IGST As Double
         Dim Total_SGST As Double
         Dim Total_CGST As Double
@@ -405,8 +399,6 @@ Public Class SyleTra
                     XrTaxinvoice.cellPlaceOfSupply.Text = ": " & podsnumber
                 End If
 
-                Dim str_dep As New StringBuilder
-
                 If xnode_bill.Attributes("PODAddress1").Value <> "" And xnode_bill.Attributes("PODAddress1").Value <> "0" Then
                     DeliveryAddress.Append(Trim(xnode_bill.Attributes("PODAddress1").Value) & "," & vbCrLf)
                 End If
@@ -467,7 +459,6 @@ Public Class SyleTra
                 Total_SGST = Total_SGST + CDbl(drProdDetails("SGSTAmount"))
                 Total_IGST = Total_IGST + CDbl(drProdDetails("CGSTAmount"))
                 Total_Cess = Total_Cess + CDbl(drProdDetails("CESSAmount"))
-                Total_Amt = Total_Amt + CDbl(drProdDetails("TaxAmount"))
                 Total_BillQty = Total_BillQty + CDbl(drProdDetails("Quantity"))
                 Total_OldDisc = Total_OldDisc + CDbl(drProdDetails("Discount1"))
                 Total_BaseVal = Total_BaseVal + CDbl(drProdDetails("BaseValue"))
@@ -548,7 +539,6 @@ Public Class SyleTra
             PaymentAdapter.Fill(dsBalance, "BillPayments")
             Stage = "290"
 
-            prodrows = Nothing
             ' Ordinary payments (IsDiscount 0) are joined with " , ". Cash 500 followed by a
             ' CreditCard of type X for 200 gives "Cash = 500 ,  CreditCard(X)=200". Discount
             ' payments (IsDiscount 1) print only for Coupon and GV and are appended with no
@@ -603,13 +593,12 @@ Public Class SyleTra
 
             Stage = "28"
             ParamTable = New Hashtable()
-            TransID4Tax = CInt(xnode_bill.Attributes("TransId").Value)
             ParamTable.Add("TransDate", Print_TransactionDate)
             ParamTable.Add("TransSeries", Print_TransactionSeries)
             ParamTable.Add("TransNumber", Print_TransactionNumber)
             ParamTable.Add("StoreCode", Print_StoreCode)
             ParamTable.Add("TerminalNumber", Print_TerminalNumber)
-            ParamTable.Add("TransID", TransID4Tax)
+            ParamTable.Add("TransID", TransId)
             ds4TaxDetails = New DataSet
             ' The tax breakup is keyed by date, series, number, store, terminal and the bill's
             ' TransId. It is filled into ds4TaxDetails, whose first table is read below.
@@ -619,11 +608,7 @@ Public Class SyleTra
             FontSize = 9
             font1 = New Font(FontName, FontSize, FontStyle.Regular)
 
-            BaseValue = 0.0
-            Cess = 0.0
-
             ConfigColName = ""
-            ActualTaxtype = ""
 
             ' ConfigColName names the tax breakup column read for the state tax: SGST for
             ' categories 0, 1 and 2, and UTGST for 3. The breakup result must hold a column
